@@ -52,6 +52,7 @@ Public Class LvPolyFitOrderN
             Array.Reverse(res)
             _poly = New MathNet.Numerics.Polynomial(res)
 
+            If _order > 3 Then ReDim _k(_order)
             For index As Int16 = _poly.Order To 0 Step -1
                 _k(index) = _poly(index)
             Next

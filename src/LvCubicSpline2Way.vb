@@ -113,8 +113,9 @@ Public Class LvCubicSpline2Way
                     y = _imDownOnly.Interpolate(x)
             End Select
         Catch ex As Exception
-            ' After the message is shown the function returns 0.
+            ' After the message is shown the exception goes on to the caller.
             MsgBox(ex.Message)
+            Throw
         End Try
 
     End Function

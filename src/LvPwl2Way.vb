@@ -98,8 +98,9 @@ Public Class LvPwl2Way
             End Select
 
         Catch ex As Exception
-            ' After the message the function returns 0. Calling before a successful Fit ends here.
+            ' After the message the exception goes on to the caller. Calling before a successful Fit ends here.
             MsgBox(ex.Message)
+            Throw
         End Try
 
 

@@ -10,9 +10,6 @@ Public Class LvLinearFit
     Public Overrides Sub Fit()
         Dim order As UInt16 = 1
 
-        Dim x_known() As Double
-        ReDim x_known(order - 1)
-
         ' More than 65535 points makes CUShort throw here, outside the Try, so Fit throws instead
         ' of marking the fit as failed.
         Dim nPoints As UInt16 = CUShort(_x.Length)

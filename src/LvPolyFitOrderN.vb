@@ -14,7 +14,6 @@ Public Class LvPolyFitOrderN
     End Sub
 
     Public Overrides Sub Fit()
-        Dim c(0 To _order - 1) As Double
         Dim a()() As Double
         ' More than 65535 points overflows UInt16 and throws before the Try is reached.
         Dim pointCount As UInt16 = _x.Length

@@ -15,7 +15,6 @@ Public Class LvQuadraticFit
 
     Public Overrides Sub Fit()
         Dim order As UInt16 = 2
-        Dim c(0 To order - 1) As Double
         Dim a()() As Double
         ' More than 65535 points overflows UInt16 and throws before the Try.
         Dim pointCount As UInt16 = _x.Length

@@ -65,7 +65,7 @@ Public Class LvCubicFitMathNet
             ' With more rows than columns, Solve returns the least-squares solution. k comes back
             ' highest power first: for y = 2x^3 + 1 it is 2, 0, 0, 1, reversed below to 1, 0, 0, 2
             ' so that index equals power.
-            Dim k() As Double = CType(k_matrix.GetColumnVector(0), Double())
+            Dim k() As Double = k_matrix.GetColumnVector(0)
 
             'numerics stores coefficients in reverse order
             System.Array.Reverse(k)

@@ -52,7 +52,7 @@ Public Class LvLinearFit
             Dim k_matrix As LinearAlgebra.Matrix = x_data_matrix.Solve(y_data_matrix)
             ' For the points (0,1), (1,3), (2,5), k is 2, 1 and is reversed to 1, 2. That gives
             ' _k(0) = 1 as the intercept and _k(1) = 2 as the slope.
-            Dim k() As Double = CType(k_matrix.GetColumnVector(0), Double())
+            Dim k() As Double = k_matrix.GetColumnVector(0)
 
             'numerics stores coefficients in reverse order from me
             System.Array.Reverse(k)

@@ -48,11 +48,11 @@ Public Class LvQuadraticFit
             Dim res() As Double = result.GetColumnVector(0)
             ' After the reverse, res(0) is the constant term, matching _k's indexing.
             Array.Reverse(res)
-            ' Local only; once copied into _k, evaluation goes through the base y.
-            Dim _poly As New Polynomial(res)
+            ' Once copied into _k, evaluation goes through the base y.
+            Dim poly As New Polynomial(res)
 
-            For index As Int16 = _poly.Order To 0 Step -1
-                _k(index) = _poly(index)
+            For index As Int16 = poly.Order To 0 Step -1
+                _k(index) = poly(index)
             Next
             _isFitted = True
 

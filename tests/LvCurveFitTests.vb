@@ -1,6 +1,6 @@
 ''' <summary>
-''' One test a job of the library, on data whose answers are worked out by hand, then the mistakes
-''' the library checks for.
+''' Tests of what the library does, on data whose answers are worked out by hand, then of the
+''' mistakes it checks for.
 ''' </summary>
 Public Class LvCurveFitTests
 
